@@ -78,6 +78,10 @@ Partial Public Class Form1
         ra.setRelatedItem(cad_ed)
     End Sub
 
+    Private Sub UploadAllFiles()
+        Throw New NotImplementedException("Do checkin")
+    End Sub
+
     Public Sub UpdateCADParents()
         Dim updated As Item
         Dim item2up As Item

@@ -1,0 +1,187 @@
+Imports System.Reflection
+Imports System.Runtime.InteropServices
+Imports System.Threading
+Imports CatiaInnovatorConnector
+
+''' <summary>
+''' Starts Form1 as the program does (its first argument, its saved settings), on a copy of the
+''' sample server, and drives it as a user: it clicks the real controls and closes each message
+''' box, keeping its caption and text, with the answers and folders that the test gives.
+''' </summary>
+Public Class ProgramWindow
+    Implements IDisposable
+
+    <DllImport("__Internal")>
+    Private Shared Function mono_runtime_set_main_args(argc As Integer, <MarshalAs(UnmanagedType.LPArray, ArraySubType:=UnmanagedType.LPStr)> argv As String()) As Integer
+    End Function
+
+    Public ReadOnly Server As String = Scratch()
+    Public ReadOnly WorkDir As String = Scratch()
+    Public Form As Form1
+    Public ReadOnly Messages As New List(Of String)
+    Public ReadOnly Answers As New Queue(Of DialogResult)
+    Public ReadOnly Folders As New Queue(Of String)
+    Private ReadOnly shown As New ManualResetEvent(False)
+
+    ''' <param name="catia">CATIA_DOCUMENTS (";" lists none); Nothing for a CAD system not running.</param>
+    ''' <param name="argument">The first argument; Nothing for the server copy.</param>
+    Public Sub New(Optional catia As String = ";", Optional argument As String = Nothing, Optional serverWorkDir As Boolean = True, Optional savedWorkDir As String = "")
+        Dim sample = AppDomain.CurrentDomain.BaseDirectory
+        While Not Directory.Exists(Path.Combine(sample, "stubs", "server"))
+            sample = Path.GetDirectoryName(sample.TrimEnd("/"c))
+        End While
+        For Each f In Directory.GetFiles(Path.Combine(sample, "stubs", "server"), "*", SearchOption.AllDirectories)
+            Dim target = Server & f.Substring(Path.Combine(sample, "stubs", "server").Length)
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            File.Copy(f, target)
+        Next
+        If serverWorkDir Then EditServer(Sub(db) db.SelectSingleNode("//Item[login_name='jdoe']/working_directory").InnerText = WorkDir)
+        Environment.SetEnvironmentVariable("CATIA_DOCUMENTS", catia)
+        GetType(INFITF.Application).GetField("session", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+        Dim settings = GetType(Form1).Assembly.GetType("CatiaInnovatorConnector.My.MySettings").GetProperty("Default").GetValue(Nothing)
+        For Each pair In {({"url", ""}), ({"login", "jdoe"}), ({"db", "PLM"}), ({"search", "*"}), ({"wDir", savedWorkDir})}
+            settings.GetType().GetProperty(pair(0)).SetValue(settings, pair(1))
+        Next
+        mono_runtime_set_main_args(2, {"CatiaInnovatorConnector.exe", If(argument, Server)})
+        Dim ui As New Thread(AddressOf RunWindow)
+        ui.SetApartmentState(ApartmentState.STA)
+        ui.Start()
+        If Not shown.WaitOne(60000) Then Throw New TimeoutException("The window did not open")
+    End Sub
+
+    Private Sub RunWindow()
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
+        Dim timer As New Windows.Forms.Timer With {.Interval = 100}
+        AddHandler timer.Tick, AddressOf CloseDialogs
+        timer.Start()
+        Form = New Form1
+        AddHandler Form.Shown, Sub() shown.Set()
+        Application.Run(Form)
+        timer.Dispose()
+    End Sub
+
+    Private Sub CloseDialogs(sender As Object, e As EventArgs)
+        For Each f In Application.OpenForms.Cast(Of Form).ToList()
+            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+                SyncLock Messages
+                    Messages.Add(f.Text & ": " & CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                End SyncLock
+                f.DialogResult = If(Answers.Count > 0, Answers.Dequeue(), DialogResult.OK)
+            ElseIf f.GetType().Name = "DialogForm" AndAlso f.Visible Then
+                Dim dialog = DirectCast(f.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), FolderBrowserDialog)
+                If Folders.Count = 0 Then
+                    f.DialogResult = DialogResult.Cancel
+                Else
+                    dialog.SelectedPath = Folders.Dequeue()
+                    f.DialogResult = DialogResult.OK
+                End If
+            End If
+        Next
+    End Sub
+
+    Private Shared Function Scratch() As String
+        Dim folder = Path.Combine(Path.GetTempPath(), "cic-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    ''' <summary>Changes the server copy's database file, as another program would.</summary>
+    Public Sub EditServer(change As Action(Of XmlDocument))
+        Dim db As New XmlDocument
+        db.Load(Path.Combine(Server, "PLM.xml"))
+        change(db)
+        db.Save(Path.Combine(Server, "PLM.xml"))
+    End Sub
+
+    Public Function Database() As XmlDocument
+        Dim db As New XmlDocument
+        db.Load(Path.Combine(Server, "PLM.xml"))
+        Return db
+    End Function
+
+    ''' <summary>Runs on the window's thread, as the user's own actions do.</summary>
+    Public Sub Run(action As Action)
+        Form.Invoke(action)
+    End Sub
+
+    Public Function Control(Of T As Control)(name As String) As T
+        Return DirectCast(Form.Controls.Find(name, True)(0), T)
+    End Function
+
+    Public Function Status(name As String) As String
+        Dim text As String = Nothing
+        Run(Sub() text = Control(Of StatusStrip)("StatusStrip1").Items(name).Text)
+        Return text
+    End Function
+
+    Public Sub Click(name As String)
+        Run(Sub() Control(Of Button)(name).PerformClick())
+    End Sub
+
+    Public Sub Type(name As String, text As String)
+        Run(Sub() Control(Of Control)(name).Text = text)
+    End Sub
+
+    Public Sub PressEnter(name As String)
+        Run(Sub() GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Control(Of Control)(name), {New KeyEventArgs(Keys.Enter)}))
+    End Sub
+
+    Public Sub Connect(Optional password As String = "innovator")
+        Type("TBPassword", password)
+        Click("BtLogin")
+    End Sub
+
+    ''' <summary>The cells of a grid, one array a row.</summary>
+    Public Function Rows(grid As String) As List(Of String())
+        Dim result As New List(Of String())
+        Run(Sub()
+                For Each row As DataGridViewRow In Control(Of DataGridView)(grid).Rows
+                    result.Add(row.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value)).ToArray())
+                Next
+            End Sub)
+        Return result
+    End Function
+
+    ''' <summary>Points at the row of the item, chooses its revision, opens its menu and clicks the
+    ''' entry.</summary>
+    Public Sub Menu(itemNumber As String, entry As String, Optional revision As String = Nothing)
+        Run(Sub()
+                Dim grid = Control(Of DataGridView)("DataGridViewSearch")
+                Dim row = grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("item_number").Value) = itemNumber)
+                If revision IsNot Nothing Then row.Cells("generation").Value = revision
+                GetType(DataGridView).GetMethod("OnCellMouseEnter", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(2, row.Index)})
+                row.ContextMenuStrip.Show(grid, New Drawing.Point(10, 10))
+                row.ContextMenuStrip.Items(entry).PerformClick()
+            End Sub)
+    End Sub
+
+    Public Function MenuEntryEnabled(itemNumber As String, entry As String) As Boolean
+        Dim enabled As Boolean
+        Run(Sub()
+                Dim grid = Control(Of DataGridView)("DataGridViewSearch")
+                Dim row = grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("item_number").Value) = itemNumber)
+                GetType(DataGridView).GetMethod("OnCellMouseEnter", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(2, row.Index)})
+                row.ContextMenuStrip.Show(grid, New Drawing.Point(10, 10))
+                enabled = row.ContextMenuStrip.Items(entry).Enabled
+                row.ContextMenuStrip.Close()
+            End Sub)
+        Return enabled
+    End Function
+
+    ''' <summary>Waits for a message box whose text holds the words, and returns it.</summary>
+    Public Function WaitForMessage(words As String) As String
+        Dim deadline = DateTime.Now.AddSeconds(60)
+        While DateTime.Now < deadline
+            SyncLock Messages
+                Dim found = Messages.FirstOrDefault(Function(m) m.Contains(words))
+                If found IsNot Nothing Then Return found
+            End SyncLock
+            Thread.Sleep(100)
+        End While
+        Throw New TimeoutException("No message with '" & words & "' among: " & String.Join(" | ", Messages))
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Run(Sub() Form.Close())
+    End Sub
+End Class

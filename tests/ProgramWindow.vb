@@ -38,9 +38,8 @@ Public Class ProgramWindow
         If serverWorkDir Then EditServer(Sub(db) db.SelectSingleNode("//Item[login_name='jdoe']/working_directory").InnerText = WorkDir)
         Environment.SetEnvironmentVariable("CATIA_DOCUMENTS", catia)
         GetType(INFITF.Application).GetField("session", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
-        Dim settings = GetType(Form1).Assembly.GetType("CatiaInnovatorConnector.My.MySettings").GetProperty("Default").GetValue(Nothing)
         For Each pair In {({"url", ""}), ({"login", "jdoe"}), ({"db", "PLM"}), ({"search", "*"}), ({"wDir", savedWorkDir})}
-            settings.GetType().GetProperty(pair(0)).SetValue(settings, pair(1))
+            Settings.GetType().GetProperty(pair(0)).SetValue(Settings, pair(1))
         Next
         mono_runtime_set_main_args(2, {"CatiaInnovatorConnector.exe", If(argument, Server)})
         Dim ui As New Thread(AddressOf RunWindow)
@@ -48,6 +47,18 @@ Public Class ProgramWindow
         ui.Start()
         If Not shown.WaitOne(60000) Then Throw New TimeoutException("The window did not open")
     End Sub
+
+    ''' <summary>The program's My.Settings.</summary>
+    Public Shared ReadOnly Property Settings As Object
+        Get
+            Return GetType(Form1).Assembly.GetType("CatiaInnovatorConnector.My.MySettings").GetProperty("Default").GetValue(Nothing)
+        End Get
+    End Property
+
+    ''' <summary>A private field of the window, such as its server connection.</summary>
+    Public Function Field(name As String) As Object
+        Return GetType(Form1).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Form)
+    End Function
 
     Private Sub RunWindow()
         SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
@@ -182,6 +193,6 @@ Public Class ProgramWindow
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Run(Sub() Form.Close())
+        If Not Form.IsDisposed Then Run(Sub() Form.Close())
     End Sub
 End Class

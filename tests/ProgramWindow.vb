@@ -162,7 +162,10 @@ Public Class ProgramWindow
                 If revision IsNot Nothing Then row.Cells("generation").Value = revision
                 GetType(DataGridView).GetMethod("OnCellMouseEnter", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(2, row.Index)})
                 row.ContextMenuStrip.Show(grid, New Drawing.Point(10, 10))
-                row.ContextMenuStrip.Items(entry).PerformClick()
+                ' A click with the pointer raises the menu's ItemClicked, as here.
+                Dim item = row.ContextMenuStrip.Items(entry)
+                If Not item.Enabled Then Throw New InvalidOperationException(entry & " is disabled")
+                GetType(ToolStrip).GetMethod("OnItemClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(row.ContextMenuStrip, {New ToolStripItemClickedEventArgs(item)})
             End Sub)
     End Sub
 
@@ -181,7 +184,7 @@ Public Class ProgramWindow
 
     ''' <summary>Waits for a message box whose text holds the words, and returns it.</summary>
     Public Function WaitForMessage(words As String) As String
-        Dim deadline = DateTime.Now.AddSeconds(60)
+        Dim deadline = DateTime.Now.AddSeconds(20)
         While DateTime.Now < deadline
             SyncLock Messages
                 Dim found = Messages.FirstOrDefault(Function(m) m.Contains(words))

@@ -42,9 +42,13 @@ Public Class ProgramWindow
             Settings.GetType().GetProperty(pair(0)).SetValue(Settings, pair(1))
         Next
         mono_runtime_set_main_args(2, {"CatiaInnovatorConnector.exe", If(argument, Server)})
-        Dim ui As New Thread(AddressOf RunWindow)
-        ui.SetApartmentState(ApartmentState.STA)
-        ui.Start()
+        current = Me
+        StartWindowThread()
+        marshal.BeginInvoke(New Action(Sub()
+                                           Form = New Form1
+                                           AddHandler Form.Shown, Sub() shown.Set()
+                                           Form.Show()
+                                       End Sub))
         If Not shown.WaitOne(60000) Then Throw New TimeoutException("The window did not open")
     End Sub
 
@@ -60,18 +64,33 @@ Public Class ProgramWindow
         Return GetType(Form1).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Form)
     End Function
 
-    Private Sub RunWindow()
-        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
-        Dim timer As New Windows.Forms.Timer With {.Interval = 100}
-        AddHandler timer.Tick, AddressOf CloseDialogs
-        timer.Start()
-        Form = New Form1
-        AddHandler Form.Shown, Sub() shown.Set()
-        Application.Run(Form)
-        timer.Dispose()
+    Private Shared marshal As Control
+    Private Shared current As ProgramWindow
+
+    ''' <summary>One window thread for the whole run, as a program has one.</summary>
+    Private Shared Sub StartWindowThread()
+        If marshal IsNot Nothing Then Return
+        Dim ready As New ManualResetEvent(False)
+        Dim ui As New Thread(
+            Sub()
+                SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
+                marshal = New Control
+                marshal.CreateControl()
+                Dim handle = marshal.Handle
+                Dim timer As New Windows.Forms.Timer With {.Interval = 100}
+                AddHandler timer.Tick, Sub() current.CloseDialogs()
+                timer.Start()
+                AddHandler Application.ThreadException, Sub(s, e) current.Messages.Add("Exception: " & e.Exception.ToString())
+                ready.Set()
+                Application.Run()
+            End Sub)
+        ui.IsBackground = True
+        ui.SetApartmentState(ApartmentState.STA)
+        ui.Start()
+        ready.WaitOne()
     End Sub
 
-    Private Sub CloseDialogs(sender As Object, e As EventArgs)
+    Private Sub CloseDialogs()
         For Each f In Application.OpenForms.Cast(Of Form).ToList()
             If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
                 SyncLock Messages

@@ -19,6 +19,8 @@ Public Class StartTests
             Assert.StartsWith("Error: Unable to get Database list", w.WaitForMessage("Database list"))
             Assert.False(w.Control(Of Button)("BtLogin").Enabled)
             Assert.Equal("CATIA not started", w.Status("ToolStripStatusLabel1"))
+            Assert.Equal("-", w.Control(Of Label)("LabelMainDocumentNumber").Text)
+            Assert.Equal("-", w.Control(Of Label)("LabelRevision").Text)
         End Using
     End Sub
 End Class

@@ -78,9 +78,119 @@ Partial Public Class Form1
         ra.setRelatedItem(cad_ed)
     End Sub
 
+    ''' <summary>
+    ''' Checks in every open product and part document: uploads its file as a new File, makes a new
+    ''' version of its CAD (or adds the CAD) pointing at that File, rebuilds the CAD Structure of
+    ''' the checked-in products from CATIA, versions the current parents and unlocks everything.
+    ''' </summary>
     Private Sub UploadAllFiles()
-        Throw New NotImplementedException("Do checkin")
+        ActionLabel.Text = "Checking in..."
+        ActionProgressBar.Value = 0
+        myCATIA = GetObject(, "CATIA.Application")
+
+        ' 1. One File item a document, in the order of the rows.
+        Dim filesString As String = "<AML>"
+        For Each curRow As DataGridViewRow In DataGridViewCheckin.Rows
+            Dim fileItem As Item = inn.newItem("File", "add")
+            fileItem.attachPhysicalFile(curRow.Cells("DG2_fullname").Value)
+            filesString &= fileItem.node.OuterXml
+        Next
+        filesString &= "</AML>"
+        Dim files As Item = inn.newItem()
+        files.loadAML(filesString)
+        Dim ciMgr As New CheckinManager(files)
+        AddHandler ciMgr.CheckinProgressChanged, AddressOf HandleCheckinProgressChanged
+        AddHandler ciMgr.UploadFileCompleted, AddressOf HandleCheckinUploadFileCompleted
+        AddHandler ciMgr.UploadFilesCompleted, AddressOf HandleCheckinUploadFilesCompleted
+        Dim uploaded As Item = ciMgr.Checkin(3)
+        If CheckinFailed(uploaded) Then Exit Sub
+
+        ' 2. A new version of each existing CAD, a new CAD (A.1) for each document the server lacks.
+        Dim newIds As New List(Of String)
+        Dim productIds As New List(Of String)
+        Dim mainNewId As String = ""
+        Dim result As Item
+        For i As Integer = 0 To DataGridViewCheckin.Rows.Count - 1
+            Dim partNumber As String = DataGridViewCheckin.Rows(i).Cells("DG2_part_number").Value
+            Dim isProduct As Boolean = IO.Path.GetExtension(DataGridViewCheckin.Rows(i).Cells("DG2_fullname").Value) = ".CATProduct"
+            Dim curItem As Item = inn.getItemByKeyedName("CAD", partNumber)
+            If curItem Is Nothing Then
+                result = inn.newItem("CAD", "add")
+                result.setProperty("item_number", partNumber)
+                result.setProperty("classification", If(isProduct, "Mechanical/Assembly", "Mechanical/Part"))
+                result.setProperty("authoring_tool", "CATIA")
+                result.setProperty("authoring_tool_version", "V" & myCATIA.SystemConfiguration.Version & "R" & myCATIA.SystemConfiguration.Release)
+            Else
+                Dim ver As Item = inn.newItem("CAD", "version")
+                ver.setID(curItem.getID())
+                ver.removeAttribute("isNew")
+                Dim updated As Item = ver.apply()
+                If CheckinFailed(updated) Then Exit Sub
+                result = inn.newItem("CAD", "edit")
+                result.setID(updated.getID())
+                result.removeAttribute("isNew")
+            End If
+            result.setProperty("native_file", uploaded.getItemByIndex(i).getID())
+            result = result.apply()
+            If CheckinFailed(result) Then Exit Sub
+            newIds.Add(result.getID())
+            If isProduct Then productIds.Add(result.getID())
+            If partNumber = mainProductName Then mainNewId = result.getID()
+        Next
+
+        ' 3. The links of the checked-in products come from CATIA, not from the versions they copy.
+        For Each productId As String In productIds
+            Dim links As Item = inn.newItem("CAD Structure", "get")
+            links.setProperty("source_id", productId)
+            links = links.apply()
+            For j As Integer = 0 To links.getItemCount - 1
+                Dim del As Item = inn.newItem("CAD Structure", "delete")
+                del.setID(links.getItemByIndex(j).getID())
+                If CheckinFailed(del.apply()) Then Exit Sub
+            Next
+        Next
+        parts.Clear()
+        Dim mainProd As ProductStructureTypeLib.Product = myCATIA.ActiveDocument.Product
+        Dim mainEd As Item = inn.newItem("CAD", "edit")
+        mainEd.setID(mainNewId)
+        mainEd.removeAttribute("isNew")
+        For Each childProd In mainProd.Products
+            If childProd.ReferenceProduct.Parent.FullName <> mainProd.ReferenceProduct.Parent.FullName Then
+                Call ParseProductForStructure(childProd, mainEd, False)
+            Else
+                Call ParseProductForStructure(childProd, mainEd, True)
+            End If
+        Next
+        If CheckinFailed(mainEd.apply()) Then Exit Sub
+
+        ' 4. CheckCanCheckin put the main CAD first in CADsForUpdate, followed by its current parents.
+        If CADsForUpdate.Count > 0 Then
+            CADsForUpdate(1).newId = mainNewId
+            UpdateCADParents()
+        End If
+        For Each newId As String In newIds
+            inn.getItemById("CAD", newId).unlockItem()
+        Next
+
+        ' 5.
+        UpdateCatiaStatus()
+        Search()
+        BtCheckin.Enabled = True
+        BtCheckActions.Enabled = True
+        ActionLabel.Text = "No action"
+        ActionProgressBar.Value = 0
+        InfoMessage(newIds.Count.ToString() + " CAD document(s) successfully checked in")
     End Sub
+
+    ''' <summary>Reports a failed check-in step with the server's error and gives the buttons back.</summary>
+    Private Function CheckinFailed(ByVal res As Item) As Boolean
+        If Not res.isError() Then Return False
+        ErrorMessage("ERROR: " & res.getErrorString())
+        BtCheckin.Enabled = True
+        BtCheckActions.Enabled = True
+        ActionLabel.Text = "No action"
+        Return True
+    End Function
 
     Public Sub UpdateCADParents()
         Dim updated As Item

@@ -36,8 +36,7 @@ Public Class ProgramWindow
             File.Copy(f, target)
         Next
         If serverWorkDir Then EditServer(Sub(db) db.SelectSingleNode("//Item[login_name='jdoe']/working_directory").InnerText = WorkDir)
-        Environment.SetEnvironmentVariable("CATIA_DOCUMENTS", catia)
-        GetType(INFITF.Application).GetField("session", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+        StartCad(catia)
         For Each pair In {({"url", ""}), ({"login", "jdoe"}), ({"db", "PLM"}), ({"search", "*"}), ({"wDir", savedWorkDir})}
             Settings.GetType().GetProperty(pair(0)).SetValue(Settings, pair(1))
         Next
@@ -63,6 +62,12 @@ Public Class ProgramWindow
     Public Function Field(name As String) As Object
         Return GetType(Form1).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Form)
     End Function
+
+    ''' <summary>Starts the CAD system anew with these documents open; Nothing: not running.</summary>
+    Public Shared Sub StartCad(documents As String)
+        Environment.SetEnvironmentVariable("CATIA_DOCUMENTS", documents)
+        GetType(INFITF.Application).GetField("session", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+    End Sub
 
     Private Shared marshal As Control
     Private Shared current As ProgramWindow

@@ -153,6 +153,62 @@ Partial Public Class Form1
         UpdateCatiaStatus()
     End Sub
 
+    ''' <summary>
+    ''' Replaces the PRIREVIK CAD Contacts of the main CAD with the contacts that CATIA's clash
+    ''' analysis finds in the active product, each part named by BuildHierarchy.
+    ''' </summary>
+    Private Sub BtUpdateContacts_Click(sender As Object, e As EventArgs) Handles BtUpdateContacts.Click
+        Try
+            myCATIA = GetObject(, "CATIA.Application")
+        Catch
+            ErrorMessage("CATIA is not started")
+            Exit Sub
+        End Try
+        ActionLabel.Text = "Updating contacts..."
+        contacts.Clear()
+        Dim clash = myCATIA.ActiveDocument.GetWorkbench("SPAWorkbench").Clashes.Add()
+        clash.InterferenceType = SPATypeLib.CatClashInterferenceType.catClashInterferenceTypeContact
+        clash.Compute()
+        For i As Integer = 1 To clash.Conflicts.Count
+            Dim conflict = clash.Conflicts.Item(i)
+            If conflict.Type = SPATypeLib.CatConflictType.catConflictTypeContact Then
+                contacts.Add(New Contact With {.Part1 = BuildHierarchy(conflict.FirstProduct), .Part2 = BuildHierarchy(conflict.SecondProduct)})
+            End If
+        Next
+
+        Dim cad As Item = inn.getItemByKeyedName("CAD", mainProductName)
+        If cad Is Nothing Then
+            ErrorMessage("The CAD document '" & mainProductName & "' is not in the database")
+            ActionLabel.Text = "No action"
+            Exit Sub
+        End If
+        ' One edit deletes the stored contacts and adds the new ones.
+        Dim cadEd As Item = inn.newItem("CAD", "edit")
+        cadEd.setID(cad.getID())
+        cadEd.removeAttribute("isNew")
+        Dim stored As Item = inn.newItem("PRIREVIK CAD Contacts", "get")
+        stored.setProperty("source_id", cad.getID())
+        stored = stored.apply()
+        For i As Integer = 0 To stored.getItemCount - 1
+            Dim del As Item = inn.newItem("PRIREVIK CAD Contacts", "delete")
+            del.setID(stored.getItemByIndex(i).getID())
+            cadEd.addRelationship(del)
+        Next
+        For Each cont As Contact In contacts
+            Dim rel As Item = inn.newItem("PRIREVIK CAD Contacts", "add")
+            rel.setProperty("prirevik_part1", cont.Part1)
+            rel.setProperty("prirevik_part2", cont.Part2)
+            cadEd.addRelationship(rel)
+        Next
+        Dim result As Item = cadEd.apply()
+        If result.isError() Then
+            ErrorMessage("ERROR: " & result.getErrorString())
+        Else
+            InfoMessage(contacts.Count.ToString() + " contact(s) stored on " & mainProductName)
+        End If
+        ActionLabel.Text = "No action"
+    End Sub
+
     Private Sub BtCheckActions_Click(sender As Object, e As EventArgs) Handles BtCheckActions.Click
         If CheckCanCheckin() = True Then
             InfoMessage("Checkin can be done")

@@ -270,12 +270,10 @@ End Namespace
 Namespace SPATypeLib
 
     Public Enum CatClashInterferenceType
-        catClashInterferenceTypeClearance = 0
         catClashInterferenceTypeContact = 1
     End Enum
 
     Public Enum CatConflictType
-        catConflictTypeClash = 0
         catConflictTypeContact = 1
     End Enum
 

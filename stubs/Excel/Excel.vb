@@ -17,7 +17,6 @@ Namespace Microsoft.Office.Interop.Excel
     End Enum
 
     Public Enum XlRowCol
-        xlRows = 1
         xlColumns = 2
     End Enum
 
@@ -78,30 +77,17 @@ Namespace Microsoft.Office.Interop.Excel
             Me.book = book
         End Sub
 
-        ''' <summary>1-based, or by name.</summary>
+        ''' <summary>1-based.</summary>
         Default Public ReadOnly Property Item(Index As Object) As Object
             Get
-                If TypeOf Index Is String Then Return List.First(Function(s) s.Name = CStr(Index))
                 Return List(CInt(Index) - 1)
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
-
-        Public Function Add(Optional Before As Object = Nothing, Optional After As Object = Nothing, Optional Count As Object = Nothing, Optional Type As Object = Nothing) As Object
+        Public Function Add(Optional After As Object = Nothing) As Object
             made += 1
             Dim sheet As New Worksheet(book, "Sheet" & made)
-            If After IsNot Nothing Then
-                List.Insert(List.IndexOf(DirectCast(After, Worksheet)) + 1, sheet)
-            ElseIf Before IsNot Nothing Then
-                List.Insert(List.IndexOf(DirectCast(Before, Worksheet)), sheet)
-            Else
-                List.Add(sheet)
-            End If
+            List.Insert(If(After Is Nothing, List.Count, List.IndexOf(DirectCast(After, Worksheet)) + 1), sheet)
             Return sheet
         End Function
     End Class
@@ -230,11 +216,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        Public Property Value As Object
-            Get
-                Dim c = sheet.Cell(Row, Column, False)
-                Return If(c Is Nothing, Nothing, c.Value)
-            End Get
+        Public WriteOnly Property Value As Object
             Set(value As Object)
                 Dim c = sheet.Cell(Row, Column, True)
                 c.Value = value
@@ -242,11 +224,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        Public Property Formula As Object
-            Get
-                Dim c = sheet.Cell(Row, Column, False)
-                Return If(c Is Nothing, Nothing, If(c.Formula, c.Value))
-            End Get
+        Public WriteOnly Property Formula As Object
             Set(value As Object)
                 Dim c = sheet.Cell(Row, Column, True)
                 c.Formula = CStr(value)
@@ -254,11 +232,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        Public Property NumberFormat As Object
-            Get
-                Dim c = sheet.Cell(Row, Column, False)
-                Return If(c Is Nothing, "General", c.NumberFormat)
-            End Get
+        Public WriteOnly Property NumberFormat As Object
             Set(value As Object)
                 sheet.Cell(Row, Column, True).NumberFormat = CStr(value)
             End Set
@@ -330,10 +304,7 @@ Namespace Microsoft.Office.Interop.Excel
             Me.cell = cell
         End Sub
 
-        Public Property Color As Object
-            Get
-                Return cell.Color
-            End Get
+        Public WriteOnly Property Color As Object
             Set(value As Object)
                 cell.Color = value
             End Set

@@ -94,12 +94,12 @@ Namespace Aras.IOM
             Dim type = req.GetAttribute("type")
             Dim action = req.GetAttribute("action").ToLowerInvariant()
             Select Case action
-                Case "get", "", "getitemrepeatconfig"
+                Case "get", "getitemrepeatconfig"
                     Return Query(db, req)
                 Case "add"
                     changed = True
                     Return New List(Of XmlElement) From {Add(db, req, Nothing)}
-                Case "edit", "update"
+                Case "edit"
                     changed = True
                     Return New List(Of XmlElement) From {Edit(db, ById(db, type, req.GetAttribute("id")), req)}
                 Case "delete"
@@ -149,10 +149,6 @@ Namespace Aras.IOM
                     Return Regex.IsMatch(value, pattern, RegexOptions.IgnoreCase)
                 Case "gt"
                     Return Compare(value, wanted) > 0
-                Case "lt"
-                    Return Compare(value, wanted) < 0
-                Case "ne"
-                    Return Not String.Equals(value, wanted, StringComparison.OrdinalIgnoreCase)
                 Case Else
                     Return String.Equals(value, wanted, StringComparison.OrdinalIgnoreCase)
             End Select
@@ -207,7 +203,7 @@ Namespace Aras.IOM
         Private Function Reference(db As XmlDocument, nested As XmlElement) As String
             Dim action = nested.GetAttribute("action").ToLowerInvariant()
             If action = "add" Then Return Add(db, nested, Nothing).GetAttribute("id")
-            If action = "edit" OrElse action = "update" Then Return Edit(db, ById(db, nested.GetAttribute("type"), nested.GetAttribute("id")), nested).GetAttribute("id")
+            If action = "edit" Then Return Edit(db, ById(db, nested.GetAttribute("type"), nested.GetAttribute("id")), nested).GetAttribute("id")
             If nested.GetAttribute("id") <> "" Then Return nested.GetAttribute("id")
             Dim first = Query(db, nested).FirstOrDefault()
             Return If(first Is Nothing, "", first.GetAttribute("id"))

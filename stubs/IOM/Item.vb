@@ -204,16 +204,13 @@ Namespace Aras.IOM
         ''' with its related item.</summary>
         Public Sub fetchRelationships(type As String)
             Dim req As New XmlDocument
-            req.LoadXml("<Item action='get'><Relationships><Item select='*' repeatProp='related_id'/></Relationships></Item>")
+            req.LoadXml("<Item action='get'><Relationships><Item select='*'><related_id><Item select='*'/></related_id></Item></Relationships></Item>")
             req.DocumentElement.SetAttribute("type", node.GetAttribute("type"))
             req.DocumentElement.SetAttribute("id", getID())
             DirectCast(req.DocumentElement.FirstChild.FirstChild, XmlElement).SetAttribute("type", type)
             Dim rels = conn.Apply(req.DocumentElement).node.Item("Relationships")
             Dim holder = PropertyElement("Relationships", True)
             For Each r In HttpServerConnection.Children(rels, "Item")
-                Dim related = r.Item("related_id")
-                ' The related item comes with all its properties, not repeated further.
-                If related IsNot Nothing AndAlso related.Item("Item") IsNot Nothing Then related.Item("Item").RemoveChild(related.Item("Item").Item("Relationships"))
                 holder.AppendChild(dom.ImportNode(r, True))
             Next
         End Sub

@@ -31,8 +31,7 @@ Public Class CheckinTests
 
     <Fact>
     Public Sub CheckinPossibleRefusesEachCaseWithItsMessage()
-        Dim part = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".CATPart")
-        File.WriteAllText(part, "<Part PartNumber=""X-1"" Revision=""A""/>")
+        Dim part = ProgramWindow.NewPart("A")
         For Each refusal In {({";", "No CATIA file opened"}), ({part & ";" & part.Replace(".CATPart", "b.CATPart"), "Keep only 1 CATIA window"})}
             Using w As New ProgramWindow(catia:=refusal(0))
                 w.Connect()
@@ -77,8 +76,7 @@ Public Class CheckinTests
 
     <Fact>
     Public Sub AnsweringNoChangesNothing()
-        Dim part = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".CATPart")
-        File.WriteAllText(part, "<Part PartNumber=""X-1"" Revision=""A""/>")
+        Dim part = ProgramWindow.NewPart("A")
         Using w As New ProgramWindow(catia:=part)
             Dim before = File.ReadAllText(Path.Combine(w.Server, "PLM.xml"))
             w.Connect()

@@ -19,8 +19,7 @@ Public Class ContactTests
 
     <Fact>
     Public Sub UpdateContactsOfAProductTheServerLacksSaysSo()
-        Dim part = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".CATPart")
-        File.WriteAllText(part, "<Part PartNumber=""X-1"" Revision=""A""/>")
+        Dim part = ProgramWindow.NewPart("A")
         Using w As New ProgramWindow(catia:=part)
             w.Connect()
             w.Click("BtUpdateContacts")

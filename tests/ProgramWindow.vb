@@ -114,6 +114,13 @@ Public Class ProgramWindow
         Next
     End Sub
 
+    ''' <summary>A CAD part file X-1 of that revision, which the server lacks.</summary>
+    Public Shared Function NewPart(revision As String) As String
+        Dim part = Path.Combine(Scratch(), "X-1.CATPart")
+        File.WriteAllText(part, "<Part PartNumber=""X-1"" Revision=""" & revision & """/>")
+        Return part
+    End Function
+
     Private Shared Function Scratch() As String
         Dim folder = Path.Combine(Path.GetTempPath(), "cic-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
@@ -177,31 +184,34 @@ Public Class ProgramWindow
         Return result
     End Function
 
-    ''' <summary>Points at the row of the item, chooses its revision, opens its menu and clicks the
-    ''' entry.</summary>
+    ''' <summary>Points at the row of the item, chooses its revision and opens its menu; on the
+    ''' window's thread.</summary>
+    Private Function OpenMenu(itemNumber As String, revision As String) As ContextMenuStrip
+        Dim grid = Control(Of DataGridView)("DataGridViewSearch")
+        Dim row = grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("item_number").Value) = itemNumber)
+        If revision IsNot Nothing Then row.Cells("generation").Value = revision
+        GetType(DataGridView).GetMethod("OnCellMouseEnter", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(2, row.Index)})
+        row.ContextMenuStrip.Show(grid, New Drawing.Point(10, 10))
+        Return row.ContextMenuStrip
+    End Function
+
+    ''' <summary>Opens the row's menu and clicks the entry.</summary>
     Public Sub Menu(itemNumber As String, entry As String, Optional revision As String = Nothing)
         Run(Sub()
-                Dim grid = Control(Of DataGridView)("DataGridViewSearch")
-                Dim row = grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("item_number").Value) = itemNumber)
-                If revision IsNot Nothing Then row.Cells("generation").Value = revision
-                GetType(DataGridView).GetMethod("OnCellMouseEnter", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(2, row.Index)})
-                row.ContextMenuStrip.Show(grid, New Drawing.Point(10, 10))
+                Dim strip = OpenMenu(itemNumber, revision)
                 ' A click with the pointer raises the menu's ItemClicked, as here.
-                Dim item = row.ContextMenuStrip.Items(entry)
+                Dim item = strip.Items(entry)
                 If Not item.Enabled Then Throw New InvalidOperationException(entry & " is disabled")
-                GetType(ToolStrip).GetMethod("OnItemClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(row.ContextMenuStrip, {New ToolStripItemClickedEventArgs(item)})
+                GetType(ToolStrip).GetMethod("OnItemClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(strip, {New ToolStripItemClickedEventArgs(item)})
             End Sub)
     End Sub
 
     Public Function MenuEntryEnabled(itemNumber As String, entry As String) As Boolean
         Dim enabled As Boolean
         Run(Sub()
-                Dim grid = Control(Of DataGridView)("DataGridViewSearch")
-                Dim row = grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("item_number").Value) = itemNumber)
-                GetType(DataGridView).GetMethod("OnCellMouseEnter", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(2, row.Index)})
-                row.ContextMenuStrip.Show(grid, New Drawing.Point(10, 10))
-                enabled = row.ContextMenuStrip.Items(entry).Enabled
-                row.ContextMenuStrip.Close()
+                Dim strip = OpenMenu(itemNumber, Nothing)
+                enabled = strip.Items(entry).Enabled
+                strip.Close()
             End Sub)
         Return enabled
     End Function

@@ -66,8 +66,7 @@ Public Class ViewTests
 
     <Fact>
     Public Sub RefreshListFollowsTheOpenDocuments()
-        Dim part = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".CATPart")
-        File.WriteAllText(part, "<Part PartNumber=""X-1"" Revision=""B""/>")
+        Dim part = ProgramWindow.NewPart("B")
         Using w As New ProgramWindow(catia:=part)
             Assert.Equal({"", "X-1", "Saved", "B", part}, w.Rows("DataGridViewCheckin").Single())
             File.WriteAllText(part, "<Part PartNumber=""X-1"" Revision=""C""/>")

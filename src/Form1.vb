@@ -358,6 +358,13 @@ Partial Public Class Form1
         mouseLocation = location
     End Sub
 
+    Private Sub dataGridView_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridViewSearch.CellMouseClick
+        ' Mono's DataGridView never shows a row's own ContextMenuStrip on a right click, as Windows does.
+        If e.Button = MouseButtons.Right And e.RowIndex >= 0 And Type.GetType("Mono.Runtime") IsNot Nothing Then
+            DataGridViewSearch.Rows(e.RowIndex).ContextMenuStrip.Show(Cursor.Position)
+        End If
+    End Sub
+
 
     Private Sub TBLogin_Enter(sender As Object, e As EventArgs) Handles TBLogin.Enter
         TBLogin.SelectAll()

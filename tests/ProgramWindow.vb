@@ -184,14 +184,16 @@ Public Class ProgramWindow
         Return result
     End Function
 
-    ''' <summary>Points at the row of the item, chooses its revision and opens its menu; on the
-    ''' window's thread.</summary>
+    ''' <summary>Points at the row of the item, chooses its revision, right-clicks it and returns
+    ''' the menu that the program showed; on the window's thread.</summary>
     Private Function OpenMenu(itemNumber As String, revision As String) As ContextMenuStrip
         Dim grid = Control(Of DataGridView)("DataGridViewSearch")
         Dim row = grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("item_number").Value) = itemNumber)
         If revision IsNot Nothing Then row.Cells("generation").Value = revision
         GetType(DataGridView).GetMethod("OnCellMouseEnter", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(2, row.Index)})
-        row.ContextMenuStrip.Show(grid, New Drawing.Point(10, 10))
+        Dim click As New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0)
+        GetType(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellMouseEventArgs(2, row.Index, 10, 10, click)})
+        If Not row.ContextMenuStrip.Visible Then Throw New InvalidOperationException("No menu opened on " & itemNumber)
         Return row.ContextMenuStrip
     End Function
 

@@ -482,6 +482,10 @@ Partial Public Class Form1
         ' The File items nested in the structure result are copied into a new AML document,
         ' because CheckoutManager is built from that file list.
         filesItem = items.getItemsByXPath("//Item[@type='File']")
+        If filesItem.getItemCount = 0 Then
+            ErrorMessage("No file is attached to this CAD structure")
+            Exit Sub
+        End If
         For i As Integer = 0 To filesItem.getItemCount - 1
             Dim oneFile As String = filesItem.getItemByIndex(i).node.OuterXml
             filesString &= oneFile

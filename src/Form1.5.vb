@@ -56,7 +56,7 @@ Partial Public Class Form1
                 With a1Sheet
                     ' The search spans up to the next free column, so requirement names already in
                     ' the header reuse their column and new names take the free one.
-                    Dim rgF = .Range(.Cells(1, REQcolumn), .Cells(1, rqCol2)).Find(rq.Name)
+                    Dim rgF = .Range(.Cells(1, REQcolumn), .Cells(1, rqCol2)).Find(rq.Name, LookAt:=Excel.XlLookAt.xlWhole)
                     If rgF Is Nothing Then
                         .Cells(1, rqCol2) = rq.Name
                         .Cells(2, rqCol2) = rq.Priority
@@ -106,7 +106,7 @@ Partial Public Class Form1
                 ' A failing contact is reported and the remaining contacts are still processed.
                 Try
                     With a2Sheet
-                        Dim rgPart = rgFound.Find(cont.Part2.ToString())
+                        Dim rgPart = rgFound.Find(cont.Part2.ToString(), LookAt:=Excel.XlLookAt.xlWhole)
                         If rgPart IsNot Nothing Then
                             .Cells(reqRw22, rgPart.Column) = 1
                             ' The matrix is offset by one: the part in row r has its column at r +
@@ -125,7 +125,7 @@ Partial Public Class Form1
             For Each cont In ctcgp1
                 Try
                     With a2Sheet
-                        Dim rgPart = rgFound.Find(cont.Part1.ToString())
+                        Dim rgPart = rgFound.Find(cont.Part1.ToString(), LookAt:=Excel.XlLookAt.xlWhole)
                         If rgPart IsNot Nothing Then
                             .Cells(reqRw22, rgPart.Column) = 1
                             .Cells(rgPart.Column - 1, reqRw22 + 1) = 1

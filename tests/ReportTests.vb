@@ -38,6 +38,19 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub ReportGivesARequirementNamedAsTheStartOfAnotherItsOwnColumn()
+        Using w As New ProgramWindow()
+            w.EditServer(Sub(db) db.DocumentElement.InnerXml &= "<Item type='Requirement' id='EA9'><req_rm_title>Load</req_rm_title><req_priority>Medium</req_priority></Item>" &
+                "<Item type='PRIREVIK CAD Requirements' id='EB9'><source_id>CA000000000000000000000000000005</source_id><related_id>EA9</related_id></Item>")
+            w.Connect()
+            w.Menu("ASM-100", "ToolStripMenuCompletudeAll")
+            w.WaitForMessage("report")
+            ' P-4 (row 5) has Load capacity (D), Corrosion (G) and Load.
+            Assert.Equal({"Load capacity", "Load", "1", "0.5"}, {"D1", "H1", "D5", "H5"}.Select(Function(a) Cell(Report(w, "ASM-100"), "A.3|α1", a)))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ReportOfReleasedRevisionsDatesThemByRelease()
         Using w As New ProgramWindow()
             w.Connect()

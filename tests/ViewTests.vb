@@ -39,6 +39,16 @@ Public Class ViewTests
     End Sub
 
     <Fact>
+    Public Sub ViewOfAStructureWithoutFilesSaysSo()
+        Using w As New ProgramWindow()
+            w.EditServer(Sub(db) db.SelectSingleNode("//Item[item_number='P-9']").RemoveChild(db.SelectSingleNode("//Item[item_number='P-9']/native_file")))
+            w.Connect()
+            w.Menu("P-9", "ToolStripMenuView")
+            Assert.Equal("Error: No file is attached to this CAD structure", w.WaitForMessage("Error"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EditLocksTheStructureThenOpensIt()
         Using w As New ProgramWindow()
             w.Connect()

@@ -29,6 +29,11 @@ Namespace Microsoft.Office.Interop.Excel
         xlPrimary = 1
     End Enum
 
+    Public Enum XlLookAt
+        xlWhole = 1
+        xlPart = 2
+    End Enum
+
     <ProgId("EXCEL.Application")>
     Public Class Application
         Public Property ScreenUpdating As Boolean = True
@@ -268,14 +273,15 @@ Namespace Microsoft.Office.Interop.Excel
         Public Sub AutoFit()
         End Sub
 
-        ''' <summary>The first cell, row by row, whose value contains the text, case ignored.</summary>
-        Public Function Find(What As Object) As Range
+        ''' <summary>The first cell, row by row, whose value contains the text (xlWhole: is the
+        ''' text), case ignored.</summary>
+        Public Function Find(What As Object, Optional LookAt As XlLookAt = XlLookAt.xlPart) As Range
             Dim text = CStr(What)
             For Each pair In sheet.Data
                 Dim r = CInt(pair.Key \ (Worksheet.MaxColumn + 1))
                 Dim c = CInt(pair.Key Mod (Worksheet.MaxColumn + 1))
                 If r >= Row AndAlso r <= LastRow AndAlso c >= Column AndAlso c <= LastColumn AndAlso pair.Value.Value IsNot Nothing AndAlso
-                   Range.Text(pair.Value.Value).IndexOf(text, StringComparison.OrdinalIgnoreCase) >= 0 Then
+                   If(LookAt = XlLookAt.xlWhole, String.Equals(Range.Text(pair.Value.Value), text, StringComparison.OrdinalIgnoreCase), Range.Text(pair.Value.Value).IndexOf(text, StringComparison.OrdinalIgnoreCase) >= 0) Then
                     Return New Range(sheet, r, c, r, c)
                 End If
             Next

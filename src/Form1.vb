@@ -259,14 +259,18 @@ Partial Public Class Form1
     End Sub
 
     Private Sub TBPassword_KeyDown(sender As Object, e As KeyEventArgs) Handles TBPassword.KeyDown  'Connexion via touche entrée
-        If e.KeyCode = Keys.Enter Then
+        If e.KeyCode = Keys.Enter And BtLogin.Text = "Connect" Then
             Login()
         End If
     End Sub
 
     Private Sub ContextMenuStrip1_Opening(sender As Object, e As CancelEventArgs) Handles ContextMenuStrip1.Opening
         ' The row comes from mouseLocation, the last cell the pointer entered, not from the
-        ' selected row; the menu therefore needs a prior CellMouseEnter.
+        ' selected row; the menu therefore opens only after the pointer entered a row's cell.
+        If mouseLocation Is Nothing OrElse mouseLocation.RowIndex < 0 Then
+            e.Cancel = True
+            Exit Sub
+        End If
         selectedProductName = DataGridViewSearch.Rows(mouseLocation.RowIndex).Cells("item_number").Value
 
         ' Completeness reports are offered only for rows classified Mechanical/Assembly.
@@ -311,21 +315,23 @@ Partial Public Class Form1
                     ' GetObject with no path attaches to a CATIA instance already running and
                     ' throws when there is none.
                     myCATIA = DirectCast(GetObject(, "CATIA.Application"), INFITF.Application)
-                    DownloadAllFiles(result, False)
                 Catch
                     ErrorMessage("CATIA is not started")
+                    Exit Sub
                 End Try
+                DownloadAllFiles(result, False)
             Case "ToolStripMenuEdit"
                 Try
                     myCATIA = DirectCast(GetObject(, "CATIA.Application"), INFITF.Application)
-                    ' True asks DownloadAllFiles for edit mode; the View case passes False for the
-                    ' same item.
-                    DownloadAllFiles(result, True)
-                    ' Searching again after an edit refreshes the grid, including its lock column.
-                    Search()
                 Catch
                     ErrorMessage("CATIA is not started")
+                    Exit Sub
                 End Try
+                ' True asks DownloadAllFiles for edit mode; the View case passes False for the
+                ' same item.
+                DownloadAllFiles(result, True)
+                ' Searching again after an edit refreshes the grid, including its lock column.
+                Search()
             Case "ToolStripMenuLock"
                 LockHierarchy(result)
             Case "ToolStripMenuUnlock"

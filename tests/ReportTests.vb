@@ -45,8 +45,9 @@ Public Class ReportTests
             w.Connect()
             w.Menu("ASM-100", "ToolStripMenuCompletudeAll")
             w.WaitForMessage("report")
+            Dim book = Report(w, "ASM-100")
             ' P-4 (row 5) has Load capacity (D), Corrosion (G) and Load.
-            Assert.Equal({"Load capacity", "Load", "1", "0.5"}, {"D1", "H1", "D5", "H5"}.Select(Function(a) Cell(Report(w, "ASM-100"), "A.3|α1", a)))
+            Assert.Equal({"Load capacity", "Load", "1", "0.5"}, {"D1", "H1", "D5", "H5"}.Select(Function(a) Cell(book, "A.3|α1", a)))
         End Using
     End Sub
 

@@ -21,56 +21,54 @@ Partial Public Class Form1
         ' Rows 1 and 2 hold headers, so data starts at row 3.
         Dim iV2 As Integer = 3
         Dim iV1 As Integer
-        ' The column names are offset from Excel letters: columnAddI is column A and columnAddAD
-        ' is column V.
-        Dim columnAddI As Integer = 1
-        Dim columnAddJ As Integer = columnAddI + 1
-        Dim columnAddK As Integer = columnAddJ + 1
-        Dim columnAddL As Integer = columnAddK + 1
-        Dim columnAddM As Integer = columnAddL + 1
-        Dim columnAddN As Integer = columnAddM + 1
-        Dim columnAddO As Integer = columnAddN + 1
-        Dim columnAddP As Integer = columnAddO + 1
-        Dim columnAddQ As Integer = columnAddP + 1
-        Dim columnAddR As Integer = columnAddQ + 1
-        Dim columnAddS As Integer = columnAddR + 1
-        Dim columnAddT As Integer = columnAddS + 1
-        Dim columnAddU As Integer = columnAddT + 1
-        Dim columnAddV As Integer = columnAddU + 1
-        Dim columnAddW As Integer = columnAddV + 1
-        Dim columnAddX As Integer = columnAddW + 1
-        Dim columnAddY As Integer = columnAddX + 1
-        Dim columnAddZ As Integer = columnAddY + 1
-        Dim columnAddAA As Integer = columnAddZ + 1
-        Dim columnAddAB As Integer = columnAddAA + 1
-        Dim columnAddAC As Integer = columnAddAB + 1
-        Dim columnAddAD As Integer = columnAddAC + 1
+        Dim columnA As Integer = 1
+        Dim columnB As Integer = columnA + 1
+        Dim columnC As Integer = columnB + 1
+        Dim columnD As Integer = columnC + 1
+        Dim columnE As Integer = columnD + 1
+        Dim columnF As Integer = columnE + 1
+        Dim columnG As Integer = columnF + 1
+        Dim columnH As Integer = columnG + 1
+        Dim columnI As Integer = columnH + 1
+        Dim columnJ As Integer = columnI + 1
+        Dim columnK As Integer = columnJ + 1
+        Dim columnL As Integer = columnK + 1
+        Dim columnM As Integer = columnL + 1
+        Dim columnN As Integer = columnM + 1
+        Dim columnO As Integer = columnN + 1
+        Dim columnP As Integer = columnO + 1
+        Dim columnQ As Integer = columnP + 1
+        Dim columnR As Integer = columnQ + 1
+        Dim columnS As Integer = columnR + 1
+        Dim columnT As Integer = columnS + 1
+        Dim columnU As Integer = columnT + 1
+        Dim columnV As Integer = columnU + 1
         With compareSheet
-            .Cells(1, columnAddI) = "Version " + v1Version
-            .Cells(2, columnAddI) = "CAD instance"
-            .Cells(2, columnAddJ) = "Version"
-            .Cells(2, columnAddK) = "Surface"
-            .Cells(2, columnAddL) = "α1"
-            .Cells(2, columnAddM) = "α2"
-            .Cells(2, columnAddN) = "α"
+            .Cells(1, columnA) = "Version " + v1Version
+            .Cells(2, columnA) = "CAD instance"
+            .Cells(2, columnB) = "Version"
+            .Cells(2, columnC) = "Surface"
+            .Cells(2, columnD) = "α1"
+            .Cells(2, columnE) = "α2"
+            .Cells(2, columnF) = "α"
 
-            .Cells(1, columnAddO) = "Version " + v2Version
-            .Cells(2, columnAddO) = "CAD instance"
-            .Cells(2, columnAddP) = "Version"
-            .Cells(2, columnAddQ) = "Surface"
-            .Cells(2, columnAddR) = "α1"
-            .Cells(2, columnAddS) = "α2"
-            .Cells(2, columnAddT) = "α"
-            .Cells(2, columnAddU) = "α (average)"
-            .Cells(2, columnAddV) = "Surface diff."
-            .Cells(2, columnAddW) = "βm"
-            .Cells(2, columnAddX) = "βi"
-            .Cells(2, columnAddY) = "βc"
-            .Cells(2, columnAddZ) = "βs"
-            .Cells(2, columnAddAA) = "weighted βm"
-            .Cells(2, columnAddAB) = "weighted βi"
-            .Cells(2, columnAddAC) = "weighted βc"
-            .Cells(2, columnAddAD) = "weighted βs"
+            .Cells(1, columnG) = "Version " + v2Version
+            .Cells(2, columnG) = "CAD instance"
+            .Cells(2, columnH) = "Version"
+            .Cells(2, columnI) = "Surface"
+            .Cells(2, columnJ) = "α1"
+            .Cells(2, columnK) = "α2"
+            .Cells(2, columnL) = "α"
+            .Cells(2, columnM) = "α (average)"
+            .Cells(2, columnN) = "Surface diff."
+            .Cells(2, columnO) = "βm"
+            .Cells(2, columnP) = "βi"
+            .Cells(2, columnQ) = "βc"
+            .Cells(2, columnR) = "βs"
+            .Cells(2, columnS) = "weighted βm"
+            .Cells(2, columnT) = "weighted βi"
+            .Cells(2, columnU) = "weighted βc"
+            .Cells(2, columnV) = "weighted βs"
 
             ' Only parts are compared, so the row positions used on the alpha sheets count parts
             ' only.
@@ -78,22 +76,22 @@ Partial Public Class Form1
             Dim v2Parts As List(Of CAD) = v2Structure.FindAll(Function(x) x.IsPart)
 
             For Each r In v2Parts
-                .Cells(iV2, columnAddO) = r.Name
-                .Cells(iV2, columnAddP) = r.Version
-                .Cells(iV2, columnAddQ) = r.Surface
+                .Cells(iV2, columnG) = r.Name
+                .Cells(iV2, columnH) = r.Version
+                .Cells(iV2, columnI) = r.Surface
 
-                .Cells(iV2, columnAddR).NumberFormat = "0.00%"
+                .Cells(iV2, columnJ).NumberFormat = "0.00%"
                 ' This assumes the alpha sheets list v2 parts in the same order from row 3, with
                 ' the value in column C.
-                .Cells(iV2, columnAddR).Formula = "=" & v2Alpha1Sheet.Cells(iV2, 3).Address(External:=True)
-                .Cells(iV2, columnAddS).NumberFormat = "0.00%"
-                .Cells(iV2, columnAddS).Formula = "=" & v2Alpha2Sheet.Cells(iV2, 3).Address(External:=True)
-                .Cells(iV2, columnAddT).NumberFormat = "0.00%"
-                .Cells(iV2, columnAddT).Formula = "=AVERAGE(" & .Cells(iV2, columnAddR).Address & "," & .Cells(iV2, columnAddS).Address & ")"
-                .Cells(iV2, columnAddU).NumberFormat = "0.00%"
-                ' N may still be empty here; it is filled below by the match or set to 0, and
-                ' Excel recalculates U.
-                .Cells(iV2, columnAddU).Formula = "=AVERAGE(" & .Cells(iV2, columnAddN).Address & "," & .Cells(iV2, columnAddT).Address & ")"
+                .Cells(iV2, columnJ).Formula = "=" & v2Alpha1Sheet.Cells(iV2, 3).Address(External:=True)
+                .Cells(iV2, columnK).NumberFormat = "0.00%"
+                .Cells(iV2, columnK).Formula = "=" & v2Alpha2Sheet.Cells(iV2, 3).Address(External:=True)
+                .Cells(iV2, columnL).NumberFormat = "0.00%"
+                .Cells(iV2, columnL).Formula = "=AVERAGE(" & .Cells(iV2, columnJ).Address & "," & .Cells(iV2, columnK).Address & ")"
+                .Cells(iV2, columnM).NumberFormat = "0.00%"
+                ' F may still be empty here; it is filled below by the match or set to 0, and
+                ' Excel recalculates M.
+                .Cells(iV2, columnM).Formula = "=AVERAGE(" & .Cells(iV2, columnF).Address & "," & .Cells(iV2, columnL).Address & ")"
 
                 ' iV1 follows each v1 part's row on the v1 alpha sheets, so it advances for every
                 ' part, matched or not.
@@ -103,30 +101,30 @@ Partial Public Class Form1
                     ' If several v1 parts share a name, each overwrites this row and the last one
                     ' wins, but all of them are flagged as matched.
                     If rVersionOne.Name = r.Name Then
-                        .Cells(iV2, columnAddI) = rVersionOne.Name
-                        .Cells(iV2, columnAddJ) = rVersionOne.Version
-                        .Cells(iV2, columnAddK) = rVersionOne.Surface
+                        .Cells(iV2, columnA) = rVersionOne.Name
+                        .Cells(iV2, columnB) = rVersionOne.Version
+                        .Cells(iV2, columnC) = rVersionOne.Surface
 
-                        .Cells(iV2, columnAddL).NumberFormat = "0.00%"
-                        .Cells(iV2, columnAddL).Formula = "=" & v1Alpha1Sheet.Cells(iV1, 3).Address(External:=True)
-                        .Cells(iV2, columnAddM).NumberFormat = "0.00%"
-                        .Cells(iV2, columnAddM).Formula = "=" & v1Alpha2Sheet.Cells(iV1, 3).Address(External:=True)
-                        .Cells(iV2, columnAddN).NumberFormat = "0.00%"
-                        .Cells(iV2, columnAddN).Formula = "=AVERAGE(" & .Cells(iV2, columnAddL).Address & "," & .Cells(iV2, columnAddM).Address & ")"
+                        .Cells(iV2, columnD).NumberFormat = "0.00%"
+                        .Cells(iV2, columnD).Formula = "=" & v1Alpha1Sheet.Cells(iV1, 3).Address(External:=True)
+                        .Cells(iV2, columnE).NumberFormat = "0.00%"
+                        .Cells(iV2, columnE).Formula = "=" & v1Alpha2Sheet.Cells(iV1, 3).Address(External:=True)
+                        .Cells(iV2, columnF).NumberFormat = "0.00%"
+                        .Cells(iV2, columnF).Formula = "=AVERAGE(" & .Cells(iV2, columnD).Address & "," & .Cells(iV2, columnE).Address & ")"
 
                         If r.Surface <> rVersionOne.Surface Then
-                            .Cells(iV2, columnAddV).Formula = "=ABS(" & .Cells(iV2, columnAddQ).Address & "-" & .Cells(iV2, columnAddK).Address & ")"
-                            .Cells(iV2, columnAddW).NumberFormat = "0.00%"
-                            .Cells(iV2, columnAddX).NumberFormat = "0.00%"
-                            ' βm = 2|Q-K| / (|Q-K|+Q+K), or 0 when Q+K is 0; for Q=10 and K=6 this
+                            .Cells(iV2, columnN).Formula = "=ABS(" & .Cells(iV2, columnI).Address & "-" & .Cells(iV2, columnC).Address & ")"
+                            .Cells(iV2, columnO).NumberFormat = "0.00%"
+                            .Cells(iV2, columnP).NumberFormat = "0.00%"
+                            ' βm = 2|I-C| / (|I-C|+I+C), or 0 when I+C is 0; for I=10 and C=6 this
                             ' gives 8/20 = 40%, so βi = 60%.
-                            .Cells(iV2, columnAddW).Formula = "=IF(" & .Cells(iV2, columnAddQ).Address & "+" & .Cells(iV2, columnAddK).Address & " > 0, (2 * ABS(" & .Cells(iV2, columnAddQ).Address & "-" & .Cells(iV2, columnAddK).Address & ")) / (ABS(" & .Cells(iV2, columnAddQ).Address & "-" & .Cells(iV2, columnAddK).Address + ") + " & .Cells(iV2, columnAddQ).Address & " + " & .Cells(iV2, columnAddK).Address & "), 0)"
-                            .Cells(iV2, columnAddX).Formula = "= 1 - " & .Cells(iV2, columnAddW).Address
+                            .Cells(iV2, columnO).Formula = "=IF(" & .Cells(iV2, columnI).Address & "+" & .Cells(iV2, columnC).Address & " > 0, (2 * ABS(" & .Cells(iV2, columnI).Address & "-" & .Cells(iV2, columnC).Address & ")) / (ABS(" & .Cells(iV2, columnI).Address & "-" & .Cells(iV2, columnC).Address + ") + " & .Cells(iV2, columnI).Address & " + " & .Cells(iV2, columnC).Address & "), 0)"
+                            .Cells(iV2, columnP).Formula = "= 1 - " & .Cells(iV2, columnO).Address
                         Else
-                            ' With equal surfaces W stays empty, so weighted βm evaluates to 0.
-                            .Cells(iV2, columnAddV).Formula = "=ABS(" & .Cells(iV2, columnAddQ).Address & "-" & .Cells(iV2, columnAddK).Address & ")"
-                            .Cells(iV2, columnAddX).NumberFormat = "0.00%"
-                            .Cells(iV2, columnAddX) = 1
+                            ' With equal surfaces O stays empty, so weighted βm evaluates to 0.
+                            .Cells(iV2, columnN).Formula = "=ABS(" & .Cells(iV2, columnI).Address & "-" & .Cells(iV2, columnC).Address & ")"
+                            .Cells(iV2, columnP).NumberFormat = "0.00%"
+                            .Cells(iV2, columnP) = 1
                         End If
 
                         v = True
@@ -136,22 +134,22 @@ Partial Public Class Form1
                     iV1 += 1
                 Next
 
-                ' A v2 part with no v1 counterpart gets v1 α = 0 and βc = 1. W and X stay empty,
+                ' A v2 part with no v1 counterpart gets v1 α = 0 and βc = 1. O and P stay empty,
                 ' so their weighted values are 0.
                 If Not v Then
-                    .Cells(iV2, columnAddN).NumberFormat = "0.00%"
-                    .Cells(iV2, columnAddN) = 0
-                    .Cells(iV2, columnAddY).NumberFormat = "0.00%"
-                    .Cells(iV2, columnAddY) = 1
+                    .Cells(iV2, columnF).NumberFormat = "0.00%"
+                    .Cells(iV2, columnF) = 0
+                    .Cells(iV2, columnQ).NumberFormat = "0.00%"
+                    .Cells(iV2, columnQ) = 1
                 End If
 
 
-                .Cells(iV2, columnAddAA).NumberFormat = "0.00%"
-                .Cells(iV2, columnAddAA).Formula = "=" & .Cells(iV2, columnAddW).Address & "*" & .Cells(iV2, columnAddU).Address
-                .Cells(iV2, columnAddAB).NumberFormat = "0.00%"
-                .Cells(iV2, columnAddAB).Formula = "=" & .Cells(iV2, columnAddX).Address & "*" & .Cells(iV2, columnAddU).Address
-                .Cells(iV2, columnAddAC).NumberFormat = "0.00%"
-                .Cells(iV2, columnAddAC).Formula = "=" & .Cells(iV2, columnAddY).Address & "*" & .Cells(iV2, columnAddU).Address
+                .Cells(iV2, columnS).NumberFormat = "0.00%"
+                .Cells(iV2, columnS).Formula = "=" & .Cells(iV2, columnO).Address & "*" & .Cells(iV2, columnM).Address
+                .Cells(iV2, columnT).NumberFormat = "0.00%"
+                .Cells(iV2, columnT).Formula = "=" & .Cells(iV2, columnP).Address & "*" & .Cells(iV2, columnM).Address
+                .Cells(iV2, columnU).NumberFormat = "0.00%"
+                .Cells(iV2, columnU).Formula = "=" & .Cells(iV2, columnQ).Address & "*" & .Cells(iV2, columnM).Address
                 iV2 += 1
             Next
 
@@ -161,26 +159,26 @@ Partial Public Class Form1
             For Each r In v1Parts
                 If Not r.Check Then
 
-                    .Cells(iV2, columnAddI) = r.Name
-                    .Cells(iV2, columnAddJ) = r.Version
-                    .Cells(iV2, columnAddK) = r.Surface
+                    .Cells(iV2, columnA) = r.Name
+                    .Cells(iV2, columnB) = r.Version
+                    .Cells(iV2, columnC) = r.Surface
 
-                    .Cells(iV2, columnAddL).NumberFormat = "0.00%"
-                    .Cells(iV2, columnAddL).Formula = "=" & v1Alpha1Sheet.Cells(iV1, 3).Address(External:=True)
-                    .Cells(iV2, columnAddM).NumberFormat = "0.00%"
-                    .Cells(iV2, columnAddM).Formula = "=" & v1Alpha2Sheet.Cells(iV1, 3).Address(External:=True)
-                    .Cells(iV2, columnAddN).NumberFormat = "0.00%"
-                    .Cells(iV2, columnAddN).Formula = "=AVERAGE(" & .Cells(iV2, columnAddL).Address & "," & .Cells(iV2, columnAddM).Address & ")"
-                    .Cells(iV2, columnAddT).NumberFormat = "0.00%"
-                    ' With v2 α = 0, the average halves the v1 α: N = 40% gives U = 20%.
-                    .Cells(iV2, columnAddT) = 0
-                    .Cells(iV2, columnAddU).NumberFormat = "0.00%"
-                    .Cells(iV2, columnAddU).Formula = "=AVERAGE(" & .Cells(iV2, columnAddN).Address & "," & .Cells(iV2, columnAddT).Address & ")"
-                    .Cells(iV2, columnAddZ).NumberFormat = "0.00%"
-                    ' βs = 1, so weighted βs equals U.
-                    .Cells(iV2, columnAddZ) = 1
-                    .Cells(iV2, columnAddAD).NumberFormat = "0.00%"
-                    .Cells(iV2, columnAddAD).Formula = "=" & .Cells(iV2, columnAddZ).Address & "*" & .Cells(iV2, columnAddU).Address
+                    .Cells(iV2, columnD).NumberFormat = "0.00%"
+                    .Cells(iV2, columnD).Formula = "=" & v1Alpha1Sheet.Cells(iV1, 3).Address(External:=True)
+                    .Cells(iV2, columnE).NumberFormat = "0.00%"
+                    .Cells(iV2, columnE).Formula = "=" & v1Alpha2Sheet.Cells(iV1, 3).Address(External:=True)
+                    .Cells(iV2, columnF).NumberFormat = "0.00%"
+                    .Cells(iV2, columnF).Formula = "=AVERAGE(" & .Cells(iV2, columnD).Address & "," & .Cells(iV2, columnE).Address & ")"
+                    .Cells(iV2, columnL).NumberFormat = "0.00%"
+                    ' With v2 α = 0, the average halves the v1 α: F = 40% gives M = 20%.
+                    .Cells(iV2, columnL) = 0
+                    .Cells(iV2, columnM).NumberFormat = "0.00%"
+                    .Cells(iV2, columnM).Formula = "=AVERAGE(" & .Cells(iV2, columnF).Address & "," & .Cells(iV2, columnL).Address & ")"
+                    .Cells(iV2, columnR).NumberFormat = "0.00%"
+                    ' βs = 1, so weighted βs equals M.
+                    .Cells(iV2, columnR) = 1
+                    .Cells(iV2, columnV).NumberFormat = "0.00%"
+                    .Cells(iV2, columnV).Formula = "=" & .Cells(iV2, columnR).Address & "*" & .Cells(iV2, columnM).Address
 
                     iV2 += 1
                 End If
@@ -188,7 +186,7 @@ Partial Public Class Form1
                 iV1 += 1
             Next
 
-            For column As Integer = 1 To columnAddAD
+            For column As Integer = 1 To columnV
                 .Columns(column).AutoFit()
             Next
         End With

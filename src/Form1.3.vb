@@ -40,12 +40,12 @@ Partial Public Class Form1
     End Function
 
     Private Sub ParseProductForStructure(ByVal masterProd As ProductStructureTypeLib.Product, ByVal item As Item, ByVal isFake As Boolean)
-        Dim r2 As Boolean = True
+        Dim expandChildren As Boolean = True
         ' Components that live in the same file as their parent are not tracked, so they are
         ' always expanded.
         If isFake = False Then
             If parts.Contains(masterProd.ReferenceProduct.Name) = True Then
-                r2 = False
+                expandChildren = False
             Else
                 parts.Add(masterProd.ReferenceProduct.Name)
             End If
@@ -55,12 +55,12 @@ Partial Public Class Form1
         Dim cad_ed As Item = inn.newItem("CAD", "edit")
         cad_ed.setID(cad.getID)
         cad_ed.removeAttribute("isNew")
-        Dim ra As Item = inn.newItem("CAD Structure", "add")
-        ra.setProperty("prirevik_instance_name", masterProd.Name)
-        item.addRelationship(ra)
+        Dim link As Item = inn.newItem("CAD Structure", "add")
+        link.setProperty("prirevik_instance_name", masterProd.Name)
+        item.addRelationship(link)
         ' Each reference product's children are added only the first time it is met, so a part
         ' used many times is expanded once.
-        If r2 Then
+        If expandChildren Then
             For Each childProd In masterProd.Products
                 ' A child stored in a different document from its parent is a separate part and is
                 ' tracked in parts.
@@ -75,7 +75,7 @@ Partial Public Class Form1
         End If
         ' Set last, after the child links have been added to cad_ed, so the whole subtree goes
         ' into one request.
-        ra.setRelatedItem(cad_ed)
+        link.setRelatedItem(cad_ed)
     End Sub
 
     ''' <summary>
@@ -88,7 +88,7 @@ Partial Public Class Form1
         ActionProgressBar.Value = 0
         myCATIA = GetObject(, "CATIA.Application")
 
-        ' 1. One File item a document, in the order of the rows.
+        ' One File item a document, in the order of the rows.
         Dim filesString As String = "<AML>"
         For Each curRow As DataGridViewRow In DataGridViewCheckin.Rows
             Dim fileItem As Item = inn.newItem("File", "add")
@@ -105,7 +105,7 @@ Partial Public Class Form1
         Dim uploaded As Item = ciMgr.Checkin(3)
         If CheckinFailed(uploaded) Then Exit Sub
 
-        ' 2. A new version of each existing CAD, a new CAD (A.1) for each document the server lacks.
+        ' A new version of each existing CAD, a new CAD (A.1) for each document the server lacks.
         Dim newIds As New List(Of String)
         Dim productIds As New List(Of String)
         Dim mainNewId As String = ""
@@ -138,7 +138,7 @@ Partial Public Class Form1
             If partNumber = mainProductName Then mainNewId = result.getID()
         Next
 
-        ' 3. The links of the checked-in products come from CATIA, not from the versions they copy.
+        ' The links of the checked-in products come from CATIA, not from the versions they copy.
         For Each productId As String In productIds
             Dim links As Item = inn.newItem("CAD Structure", "get")
             links.setProperty("source_id", productId)
@@ -163,7 +163,7 @@ Partial Public Class Form1
         Next
         If CheckinFailed(mainEd.apply()) Then Exit Sub
 
-        ' 4. CheckCanCheckin put the main CAD first in CADsForUpdate, followed by its current parents.
+        ' CheckCanCheckin put the main CAD first in CADsForUpdate, followed by its current parents.
         If CADsForUpdate.Count > 0 Then
             CADsForUpdate(1).newId = mainNewId
             UpdateCADParents()
@@ -172,7 +172,6 @@ Partial Public Class Form1
             inn.getItemById("CAD", newId).unlockItem()
         Next
 
-        ' 5.
         UpdateCatiaStatus()
         Search()
         BtCheckin.Enabled = True
@@ -194,7 +193,7 @@ Partial Public Class Form1
 
     Public Sub UpdateCADParents()
         Dim updated As Item
-        Dim item2up As Item
+        Dim newVersion As Item
         Dim first As Boolean = True
 
         For Each cf As CADForUpdate In CADsForUpdate
@@ -214,24 +213,24 @@ Partial Public Class Form1
 
         ' Runs only after every version exists, because the query uses the parent's newId.
         For Each cf As CADForUpdate In CADsForUpdate
-            item2up = inn.newItem("CAD")
-            item2up.setID(cf.newId)
-            item2up.removeAttribute("isNew")
+            newVersion = inn.newItem("CAD")
+            newVersion.setID(cf.newId)
+            newVersion.removeAttribute("isNew")
             For Each parent As String In cf.parents
                 ' Finds links under the parent's new version that still point at the child's old
                 ' id; each one is then re-pointed at the child's new version.
-                Dim q As String = "<AML><Item type=""CAD Structure"" action=""get"" select=""source_id""><related_id condition=""eq"">" & cf.oldId & "</related_id><source_id condition=""eq"">" & CADsForUpdate.Item(parent).newId & "</source_id></Item></AML>"
-                Dim item4 As Item
-                Dim act_rels_reses As Item
-                Dim item4_ed As Item
-                item4 = inn.newItem()
-                item4.loadAML(q)
-                act_rels_reses = item4.apply()
-                For i As Integer = 0 To act_rels_reses.getItemCount - 1
-                    item4_ed = act_rels_reses.getItemByIndex(i)
-                    item4_ed.setAction("edit")
-                    item4_ed.setRelatedItem(item2up)
-                    item4_ed.apply()
+                Dim linksQuery As String = "<AML><Item type=""CAD Structure"" action=""get"" select=""source_id""><related_id condition=""eq"">" & cf.oldId & "</related_id><source_id condition=""eq"">" & CADsForUpdate.Item(parent).newId & "</source_id></Item></AML>"
+                Dim request As Item
+                Dim links As Item
+                Dim link As Item
+                request = inn.newItem()
+                request.loadAML(linksQuery)
+                links = request.apply()
+                For i As Integer = 0 To links.getItemCount - 1
+                    link = links.getItemByIndex(i)
+                    link.setAction("edit")
+                    link.setRelatedItem(newVersion)
+                    link.apply()
                 Next
 
             Next
@@ -240,8 +239,8 @@ Partial Public Class Form1
 
         ' Unlocked only after all links have been re-pointed.
         For Each cf As CADForUpdate In CADsForUpdate
-            Dim item3 As Item = inn.getItemById("CAD", cf.newId)
-            item3.unlockItem()
+            Dim cad As Item = inn.getItemById("CAD", cf.newId)
+            cad.unlockItem()
         Next
     End Sub
 

@@ -32,7 +32,6 @@ Partial Public Class Form1
                         CBDatabase.SelectedIndex = dbId
                         bdSaved = True
                     End If
-                    dbId = 0
                 Next
                 ' Login stays disabled when the URL is empty, the list fails, or the server
                 ' returns no databases.
@@ -45,8 +44,6 @@ Partial Public Class Form1
             Catch ex As Exception
                 ErrorMessage("Unable to get Database list." + Chr(13) + "Error: " + ex.Message)
             End Try
-            bdSaved = False
-            databases = Nothing
             ' The connection is used only to list databases and is released here.
             conn = Nothing
         End If
@@ -109,7 +106,6 @@ Partial Public Class Form1
                     'ajout dans datagrid
                     Dim row() As String = New String() {"", catDoc.Product.Name, fileTyp, catDoc.Product.Revision, catDoc.FullName}
                     DataGridViewCheckin.Rows.Add(row)
-                    row = Nothing
                 End If
             Next
             ' The contacts button needs both an attached CATIA session and a logged-in user.
@@ -135,8 +131,6 @@ Partial Public Class Form1
         Dim request As Item
         Dim result As Item
         Dim curResult As Item
-        Dim lockStatus As String
-        Dim dataGridRow As DataGridViewRow
         Dim primaryCell As DataGridViewComboBoxCell
         Dim genCell As DataGridViewComboBoxCell
 
@@ -158,7 +152,6 @@ Partial Public Class Form1
         result = request.apply()
         Dim nbResults As Integer
         Dim i As Integer
-        Dim nbFiles As Integer
         nbResults = result.getItemCount()
         Dim curRow As Integer = 0
         Dim previousLockStatus As String = ""
@@ -198,7 +191,6 @@ Partial Public Class Form1
                     curArray = New String() {"", previousLockStatus, primaryCurResult.getProperty("item_number"), "", primaryCurResult.getProperty("classification"), primaryCurResult.getProperty("authoring_tool") + " " + primaryCurResult.getProperty("authoring_tool_version"), primaryCurResult.getProperty("state"), sFilename}
 
                     DataGridViewSearch.Rows.Add(curArray)
-                    curArray = Nothing
 
                     ' curRow matches the row just added only because the grid was cleared at the
                     ' start and rows are added in order.
@@ -238,7 +230,6 @@ Partial Public Class Form1
                 curArray = New String() {"", previousLockStatus, primaryCurResult.getProperty("item_number"), "", primaryCurResult.getProperty("classification"), primaryCurResult.getProperty("authoring_tool") + " " + primaryCurResult.getProperty("authoring_tool_version"), primaryCurResult.getProperty("state"), primaryCurResult.getPropertyItem("native_file").getProperty("filename")}
             End If
             DataGridViewSearch.Rows.Add(curArray)
-            curArray = Nothing
 
             primaryCell = DataGridViewSearch.Rows(curRow).Cells("id")
             genCell = DataGridViewSearch.Rows(curRow).Cells("generation")
@@ -266,9 +257,9 @@ Partial Public Class Form1
         ' Gets the selected CAD with every CAD below it, repeated through CAD Structure
         ' related_id, each with its native file name. The same query is used by LockHierarchy and
         ' DownloadAllFiles.
-        Dim reverseSort As String = "<AML><Item type='CAD' id='" & curId & "' action='GetItemRepeatConfig' select='*'><Relationships><Item type='CAD Structure' select='*' repeatProp='related_id' repeatTimes='0' /></Relationships><native_file><Item type='File' select='filename' action='get'></Item></native_file></Item></AML>"
+        Dim structureAml As String = "<AML><Item type='CAD' id='" & curId & "' action='GetItemRepeatConfig' select='*'><Relationships><Item type='CAD Structure' select='*' repeatProp='related_id' repeatTimes='0' /></Relationships><native_file><Item type='File' select='filename' action='get'></Item></native_file></Item></AML>"
         curItem = inn.newItem
-        curItem.loadAML(reverseSort)
+        curItem.loadAML(structureAml)
 
         items = curItem.apply()
         If (items.isError()) Then
@@ -315,9 +306,9 @@ Partial Public Class Form1
         Dim hasError As Boolean = False
         Dim nbLocked As Integer = 0
         Dim failedList As String = "Following CAD documents can not be locked:" & vbCrLf
-        Dim reverseSort As String = "<AML><Item type='CAD' id='" & curId & "' action='GetItemRepeatConfig' select='*'><Relationships><Item type='CAD Structure' select='*' repeatProp='related_id' repeatTimes='0' /></Relationships><native_file><Item type='File' select='filename' action='get'></Item></native_file></Item></AML>"
+        Dim structureAml As String = "<AML><Item type='CAD' id='" & curId & "' action='GetItemRepeatConfig' select='*'><Relationships><Item type='CAD Structure' select='*' repeatProp='related_id' repeatTimes='0' /></Relationships><native_file><Item type='File' select='filename' action='get'></Item></native_file></Item></AML>"
         curItem = inn.newItem
-        curItem.loadAML(reverseSort)
+        curItem.loadAML(structureAml)
 
         items = curItem.apply()
         If (items.isError()) Then
@@ -395,8 +386,7 @@ Partial Public Class Form1
         Dim curItem As Item
 
         Dim hasError As Boolean = False
-        ' Counts successful unlocks.
-        Dim nbLocked As Integer = 0
+        Dim nbUnlocked As Integer = 0
         Dim failedList As String = "Following CAD documents can not be unlocked:" & vbCrLf
         CADsForUpdate.Clear()
 
@@ -411,19 +401,19 @@ Partial Public Class Form1
                 hasError = True
                 failedList &= Chr(149) & " " & curItem.getProperty("item_number") & vbCrLf
             Else
-                nbLocked += 1
+                nbUnlocked += 1
             End If
         Next
 
         Search()
         If hasError Then
-            If nbLocked > 0 Then
-                ErrorMessage(nbLocked.ToString() + " CAD document(s) successfully unlocked" & vbCrLf & failedList)
+            If nbUnlocked > 0 Then
+                ErrorMessage(nbUnlocked.ToString() + " CAD document(s) successfully unlocked" & vbCrLf & failedList)
             Else
                 ErrorMessage("No CAD document successfully unlocked" & vbCrLf & failedList)
             End If
         Else
-            InfoMessage(nbLocked.ToString() + " CAD document(s) successfully unlocked")
+            InfoMessage(nbUnlocked.ToString() + " CAD document(s) successfully unlocked")
         End If
         ActionLabel.Text = "No action"
     End Sub
@@ -432,20 +422,16 @@ Partial Public Class Form1
     Private Sub DownloadAllFiles(curId As String, mustLock As Boolean)
         Dim curItem As Item
         Dim items As Item
-        Dim file As Item
-        Dim fileCadRel As Item
         Dim filesString As String
         Dim filesItem As Item
         Dim files As Item
-        Dim coResult As Item
-        Dim co As Item
-        Dim cadNumber As Item
+        Dim rootCad As Item
         Dim mainFileItem As Item
         Dim fileName As String
 
-        Dim reverseSort As String = "<AML><Item type='CAD' id='" & curId & "' action='GetItemRepeatConfig' select='*'><Relationships><Item type='CAD Structure' select='*' repeatProp='related_id' repeatTimes='0' /></Relationships><native_file><Item type='File' select='filename' action='get'></Item></native_file></Item></AML>"
+        Dim structureAml As String = "<AML><Item type='CAD' id='" & curId & "' action='GetItemRepeatConfig' select='*'><Relationships><Item type='CAD Structure' select='*' repeatProp='related_id' repeatTimes='0' /></Relationships><native_file><Item type='File' select='filename' action='get'></Item></native_file></Item></AML>"
         curItem = inn.newItem
-        curItem.loadAML(reverseSort)
+        curItem.loadAML(structureAml)
 
         items = curItem.apply()
         If (items.isError()) Then
@@ -456,8 +442,6 @@ Partial Public Class Form1
         If mustLock Then
             Dim hasError As Boolean = False
             Dim nbLocked As Integer = 0
-            Dim lockres As Item
-
             Dim curCADs As Item = items.getItemsByXPath("//Item[@type='CAD']")
             For i As Integer = 0 To curCADs.getItemCount - 1
                 Dim curCAD As Item = curCADs.getItemByIndex(i)
@@ -487,20 +471,18 @@ Partial Public Class Form1
             Exit Sub
         End If
         For i As Integer = 0 To filesItem.getItemCount - 1
-            Dim oneFile As String = filesItem.getItemByIndex(i).node.OuterXml
-            filesString &= oneFile
+            filesString &= filesItem.getItemByIndex(i).node.OuterXml
         Next
         filesString &= "</AML>"
 
         files = inn.newItem()
         files.loadAML(filesString)
-        coMgr = Nothing
         coMgr = New CheckoutManager(files)
 
         mainFileItem = filesItem.getItemByIndex(0)
-        cadNumber = items.getItemByIndex(0)
+        rootCad = items.getItemByIndex(0)
 
-        mainProductName = cadNumber.getProperty("item_number")
+        mainProductName = rootCad.getProperty("item_number")
         fileName = mainFileItem.getProperty("filename")
 
         ' A new CheckoutManager is created for each download, so the handlers are attached to that
@@ -554,8 +536,7 @@ Partial Public Class Form1
             ErrorMessage("Keep only 1 CATIA window")
             Return False
         End If
-        ' The string "false" converts to False.
-        Dim hasDocToSave As Boolean = "false"
+        Dim hasDocToSave As Boolean = False
         For Each catDoc In myCATIA.Documents
             If TypeName(catDoc) = "ProductDocument" Or TypeName(catDoc) = "PartDocument" Then
                 If catDoc.Path = "" Then
@@ -573,7 +554,7 @@ Partial Public Class Form1
         End If
         Dim curItem As Item
         Dim newVersion As String
-        Dim hasLockError As Boolean = "false"
+        Dim hasLockError As Boolean = False
         For Each curRow In DataGridViewCheckin.Rows
 
             curItem = inn.getItemByKeyedName("CAD", curRow.Cells("DG2_part_number").value)

@@ -93,7 +93,7 @@ Partial Public Class Form1
             .Cells(2, 12) = "Weighted βi"
             .Cells(2, 13) = "Weighted βc"
             .Cells(2, 14) = "Weighted βs"
-            DirectCast(.Range(.Cells(1, 1), .Cells(1, 14)), Excel.Range).Merge()
+            .Range(.Cells(1, 1), .Cells(1, 14)).Merge()
         End With
         prevSheet = exSheet
         Dim first As Boolean = True

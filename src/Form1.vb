@@ -42,13 +42,11 @@ Partial Public Class Form1
     ''' Replaces every point, not just the first, so "1.234.5" becomes "1,234,5".
     ''' </summary>
     Private Function ReplacePointByComma(ByVal str As String) As String
-        Dim returnChar As String = Replace(str, ".", ",")
-        Return returnChar
+        Return Replace(str, ".", ",")
     End Function
 
     Private Function ReplaceCommaByPoint(ByVal str As String) As String
-        Dim returnChar As String = Replace(str, ",", ".")
-        Return returnChar
+        Return Replace(str, ",", ".")
     End Function
 
     ''' <summary>
@@ -314,7 +312,7 @@ Partial Public Class Form1
                 Try
                     ' GetObject with no path attaches to a CATIA instance already running and
                     ' throws when there is none.
-                    myCATIA = DirectCast(GetObject(, "CATIA.Application"), INFITF.Application)
+                    myCATIA = GetObject(, "CATIA.Application")
                 Catch
                     ErrorMessage("CATIA is not started")
                     Exit Sub
@@ -322,7 +320,7 @@ Partial Public Class Form1
                 DownloadAllFiles(result, False)
             Case "ToolStripMenuEdit"
                 Try
-                    myCATIA = DirectCast(GetObject(, "CATIA.Application"), INFITF.Application)
+                    myCATIA = GetObject(, "CATIA.Application")
                 Catch
                     ErrorMessage("CATIA is not started")
                     Exit Sub
@@ -348,7 +346,7 @@ Partial Public Class Form1
     End Sub
 
 
-    Private Sub DataGridView1_RowStateChanged(sender As Object, e As DataGridViewRowStateChangedEventArgs) Handles DataGridViewSearch.RowStateChanged
+    Private Sub DataGridViewSearch_RowStateChanged(sender As Object, e As DataGridViewRowStateChangedEventArgs) Handles DataGridViewSearch.RowStateChanged
         If e.StateChanged = DataGridViewElementStates.Selected And DataGridViewSearch.SelectedRows.Count > 0 Then
             ' The selection counts only for an assembly with at least one generation; anything
             ' else clears selectedProductName. VB And evaluates both operands.
@@ -360,11 +358,11 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub dataGridView_CellMouseEnter(sender As Object, location As DataGridViewCellEventArgs) Handles DataGridViewSearch.CellMouseEnter
+    Private Sub DataGridViewSearch_CellMouseEnter(sender As Object, location As DataGridViewCellEventArgs) Handles DataGridViewSearch.CellMouseEnter
         mouseLocation = location
     End Sub
 
-    Private Sub dataGridView_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridViewSearch.CellMouseClick
+    Private Sub DataGridViewSearch_CellMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DataGridViewSearch.CellMouseClick
         ' Mono's DataGridView never shows a row's own ContextMenuStrip on a right click, as Windows does.
         If e.Button = MouseButtons.Right And e.RowIndex >= 0 And Type.GetType("Mono.Runtime") IsNot Nothing Then
             DataGridViewSearch.Rows(e.RowIndex).ContextMenuStrip.Show(Cursor.Position)

@@ -42,7 +42,7 @@ Partial Public Class Form1
                     BtLogin.Enabled = True
                 End If
             Catch ex As Exception
-                ErrorMessage("Unable to get Database list." + Chr(13) + "Error: " + ex.Message)
+                ErrorMessage("Unable to get Database list." + vbCr + "Error: " + ex.Message)
             End Try
             ' The connection is used only to list databases and is released here.
             conn = Nothing
@@ -504,7 +504,7 @@ Partial Public Class Form1
 
         ' On a download error the main file is not opened and the CATIA status is left unchanged.
         If Not IsNothing(e.Error) Then
-            ErrorMessage("Unable to download some files." + Chr(13) + "Error: " & e.Error.Message)
+            ErrorMessage("Unable to download some files." + vbCr + "Error: " & e.Error.Message)
             Exit Sub
         End If
         ' Uses the myCATIA instance already attached by UpdateCatiaStatus.

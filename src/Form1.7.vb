@@ -3,8 +3,6 @@ Imports Aras.IOM
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    'Requise par le Concepteur Windows Form
-
     Private Sub GetVersionStructure(ByRef list As List(Of CAD), CADItem As Item, hierarchy As String)
         If CADItem IsNot Nothing Then
             Select Case CADItem.getProperty("classification")
